@@ -1,0 +1,38 @@
+Imports System.Xml
+
+''' <summary>
+''' The hourly forecast of AEMET's municipal XML, read at FileMeteo (a path or a URL).
+''' </summary>
+Module Meteo
+    Public FileMeteo As String
+    Public orto, ocaso, temperatura, humedad_relativa, VientoDir, WindSpeed, precipitacion As String
+    ''' <summary>
+    ''' The month's rain: each hour's precipitation as GetMeteo reads it, from 0 when the month changes.
+    ''' </summary>
+    Public PrecipitacionTotal As Double
+    Private Mes As Integer = Date.Today.Month
+
+    Public Sub GetMeteo()
+        Try
+            Dim Doc As New XmlDocument
+            Doc.Load(FileMeteo)
+            Dim Dia As XmlElement = Doc.SelectSingleNode("//dia[@fecha='" & Date.Today.ToString("yyyy-MM-dd") & "']")
+            Dim Periodo As String = "[@periodo='" & Date.Now.ToString("HH") & "']"
+            Dim Viento As XmlNode = Dia.SelectSingleNode("viento" & Periodo)
+            Dim Lluvia As String = Dia.SelectSingleNode("precipitacion" & Periodo).InnerText
+            temperatura = Dia.SelectSingleNode("temperatura" & Periodo).InnerText
+            humedad_relativa = Dia.SelectSingleNode("humedad_relativa" & Periodo).InnerText
+            VientoDir = Viento.SelectSingleNode("direccion").InnerText
+            WindSpeed = Viento.SelectSingleNode("velocidad").InnerText
+            orto = Dia.GetAttribute("orto")
+            ocaso = Dia.GetAttribute("ocaso")
+            precipitacion = Lluvia
+            If Mes <> Date.Today.Month Then
+                Mes = Date.Today.Month
+                PrecipitacionTotal = 0
+            End If
+            If IsNumeric(Lluvia) Then PrecipitacionTotal = PrecipitacionTotal + CDbl(Replace(Lluvia, ".", ","))
+        Catch ex As Exception
+        End Try
+    End Sub
+End Module

@@ -1,0 +1,35 @@
+' Stand-in for Visual Basic's GetObject and for WMI, which need COM and Windows: GetObject makes the
+' program's class whose ProgId is the moniker's name, as Mono's CreateObject does, and the WMI
+' stand-in answers Win32_Processor with this machine's processors, read from /proc/cpuinfo.
+
+Module GetObjectStandIn
+    Public Function GetObject(PathName As String) As Object
+        Return CreateObject(PathName.Split(":"c)(0))
+    End Function
+End Module
+
+<System.Runtime.InteropServices.ProgId("winmgmts")>
+Public Class WmiStandIn
+    Public Class Win32_Processor
+        Public ProcessorId As String
+    End Class
+
+    ''' <summary>
+    ''' One item per processor, its ProcessorId the CPUID signature built from family, model and stepping.
+    ''' </summary>
+    Public Function ExecQuery(Query As String) As List(Of Win32_Processor)
+        Dim Items As New List(Of Win32_Processor)
+        Dim Campos As New Dictionary(Of String, Integer)
+        For Each Linea As String In IO.File.ReadAllLines("/proc/cpuinfo").Concat({""})
+            Dim Partes As String() = Linea.Split(":"c)
+            If Partes.Length = 2 AndAlso IsNumeric(Partes(1)) Then Campos(Partes(0).Trim) = CInt(Partes(1))
+            If Linea = "" AndAlso Campos.ContainsKey("processor") Then
+                Dim Familia As Integer = Campos("cpu family"), Modelo As Integer = Campos("model")
+                Dim Firma As Integer = Campos("stepping") Or ((Modelo And &HF) << 4) Or (Math.Min(Familia, 15) << 8) Or ((Modelo >> 4) << 16) Or (Math.Max(Familia - 15, 0) << 20)
+                Items.Add(New Win32_Processor With {.ProcessorId = Firma.ToString("X16")})
+                Campos.Clear()
+            End If
+        Next
+        Return Items
+    End Function
+End Class
