@@ -61,11 +61,10 @@ Public Class Analizador
             End If
         End Set
     End Property
-    Public Sub New()
+    Public Sub New(Optional Number As Integer = 1)
+        Me.Number = Number
         Dim sr As StreamReader = Nothing
         Try
-            ' Number is used as it stands when the constructor runs, before any object initializer
-            ' is applied.
             Dim Ruta As String = "C:\Users\Public\Documents\log\Ana" & Number.ToString & ".cfg"
             If My.Computer.FileSystem.FileExists(Ruta) Then
                 sr = New StreamReader(Ruta)

@@ -99,7 +99,7 @@ Module ComAnalizador
         ' The list is rebuilt on every start, so each Analizador reloads its own file.
         Analizadores.Clear()
         For z As Integer = 1 To SlaveNumber
-            Dim an As New Analizador With {.Number = z}
+            Dim an As New Analizador(z)
             Analizadores.Add(an)
             AddHandler an.Deslatre_Start, AddressOf Deslatre_Inicio
             AddHandler an.Deslatre_End, AddressOf Deslatre_Fin

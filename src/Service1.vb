@@ -100,6 +100,7 @@ Public Class Service1
 
 
         cargarXml()
+        SalvarCentrales()
         AndroidDvLoad()
         ComAnalizador.Inicio(Me)
         ActualizarIp()

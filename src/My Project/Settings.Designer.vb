@@ -15,7 +15,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString),
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=C:/inetpub/wwwroot/App_Data/Conf.db")>
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=C:\inetpub\wwwroot\App_Data\Conf.db")>
         Public ReadOnly Property ConfConnectionString() As String
             Get
                 Return CType(Me("ConfConnectionString"), String)
