@@ -20,10 +20,15 @@ Module Meteo
             Dim Periodo As String = "[@periodo='" & Date.Now.ToString("HH") & "']"
             Dim Viento As XmlNode = Dia.SelectSingleNode("viento" & Periodo)
             Dim Lluvia As String = Dia.SelectSingleNode("precipitacion" & Periodo).InnerText
-            temperatura = Dia.SelectSingleNode("temperatura" & Periodo).InnerText
-            humedad_relativa = Dia.SelectSingleNode("humedad_relativa" & Periodo).InnerText
-            VientoDir = Viento.SelectSingleNode("direccion").InnerText
-            WindSpeed = Viento.SelectSingleNode("velocidad").InnerText
+            Dim Grados As String = Dia.SelectSingleNode("temperatura" & Periodo).InnerText
+            Dim Humedad As String = Dia.SelectSingleNode("humedad_relativa" & Periodo).InnerText
+            Dim Direccion As String = Viento.SelectSingleNode("direccion").InnerText
+            Dim Velocidad As String = Viento.SelectSingleNode("velocidad").InnerText
+            ' Every value is read before any is set, so a forecast missing one leaves them all as they were.
+            temperatura = Grados
+            humedad_relativa = Humedad
+            VientoDir = Direccion
+            WindSpeed = Velocidad
             orto = Dia.GetAttribute("orto")
             ocaso = Dia.GetAttribute("ocaso")
             precipitacion = Lluvia
