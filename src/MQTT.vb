@@ -27,13 +27,16 @@ Module MQTT
     Public Conectado As Boolean = False
     Public Ip As String = "192.168.1.134"
     Public Port As Integer = 1884
-    Public SensorValue As New Dictionary(Of String, Short)
+    Private Usuario, Clave As String
+    Public SensorValue As New Dictionary(Of String, Integer)
     Public VComando As New Dictionary(Of String, Short)
     Public PasarelaMqtt As New Dictionary(Of String, GaldaroMqtt)
     Private PrincipalCode As Service1
     Private Function cargarXml() As Boolean
         Dim file As New IO.FileInfo("C:\inetpub\wwwroot\App_Data\MQTT.xml")
         If file.Exists Then
+            VComando.Clear()
+            SensorValue.Clear()
             Using reader As New XmlTextReader("C:\inetpub\wwwroot\App_Data\MQTT.xml")
                 reader.XmlResolver = Nothing
                 While reader.Read()
@@ -42,6 +45,8 @@ Module MQTT
                             Dim tmp = reader.GetAttribute("Port")
                             Dim tmpIp = reader.GetAttribute("ip")
                             If Not IsNothing(tmpIp) Then Ip = tmpIp
+                            Usuario = reader.GetAttribute("User")
+                            Clave = reader.GetAttribute("Password")
                             If Not IsNothing(tmp) Then
                                 If IsNumeric(tmp) Then
                                     Port = CInt(tmp)
@@ -80,7 +85,7 @@ Module MQTT
         If SensorValue.ContainsKey(MSG.ApplicationMessage.Topic) Then
 
             If IsNumeric(Message) Then
-                SensorValue(MSG.ApplicationMessage.Topic) = CShort(Message)
+                SensorValue(MSG.ApplicationMessage.Topic) = CInt(Message)
             End If
 
         End If
@@ -144,6 +149,8 @@ Module MQTT
             Dim mqttServerOptions As MqttServerOptionsBuilder = New MqttServerOptionsBuilder
             mqttServerOptions = mqttServerOptions.WithConnectionBacklog(100)
             mqttServerOptions = mqttServerOptions.WithDefaultEndpointPort(Port)
+            ' Only clients with the User and Password of MQTT.xml's Config connect.
+            mqttServerOptions = mqttServerOptions.WithConnectionValidator(Sub(c) If IsNothing(Usuario) OrElse c.Username <> Usuario OrElse c.Password <> Clave Then c.ReturnCode = MQTTnet.Protocol.MqttConnectReturnCode.ConnectionRefusedBadUsernameOrPassword)
             mqttServer = (New MqttFactory).CreateMqttServer()
             AddHandler mqttServer.ClientConnected, AddressOf ClienteConectado
             AddHandler mqttServer.ClientDisconnected, AddressOf ClienteDesconectado
@@ -155,10 +162,11 @@ Module MQTT
             Await mqttServer.StartAsync(mqttServerOptions.Build)
             Conectado = True
         Catch ex As Exception
-            Debug.Print(ex.Message)
+            PrincipalCode.EventLog1.WriteEntry(ex.Message)
         End Try
     End Sub
     Public Async Sub Cerrar()
+        If Not Conectado Then Exit Sub
         Await mqttServer.StopAsync
         Conectado = False
     End Sub

@@ -36,7 +36,7 @@ Module Meteo
                 Mes = Date.Today.Month
                 PrecipitacionTotal = 0
             End If
-            If IsNumeric(Lluvia) Then PrecipitacionTotal = PrecipitacionTotal + CDbl(Replace(Lluvia, ".", ","))
+            If IsNumeric(Lluvia) Then PrecipitacionTotal = PrecipitacionTotal + Val(Lluvia)
         Catch ex As Exception
         End Try
     End Sub

@@ -127,7 +127,7 @@ Public Class Service1
         TimServer.Stop()
         ComAnalizador.ComunicaionOK = False
         Conectado = False
-        ThreadReceive.Abort()
+        If Not IsNothing(ThreadReceive) Then ThreadReceive.Abort()
         Thread.Sleep(4000)
         ComAnalizador.StopCom()
         If Not IsNothing(receivingUdpClient) Then
@@ -284,6 +284,7 @@ Public Class Service1
                 EventLog1.WriteEntry(ex.Message)
 
                 receivingUdpClient.Close()
+                If Conectado Then Timer1.Start()
                 Conectado = False
             End Try
         End While
@@ -366,7 +367,7 @@ Public Class Service1
 
         Dim pluvial As Byte
         If IsNumeric(Meteo.precipitacion) Then
-            Dim Pluvia As Double = Replace(Meteo.precipitacion, ".", ",")
+            Dim Pluvia As Double = Val(Meteo.precipitacion)
             Pluvia = Pluvia * 10
             If Pluvia > 255 Then Pluvia = 255
             pluvial = CType(Pluvia, Byte)
@@ -1133,7 +1134,7 @@ Public Class Service1
 
     End Sub
 
-    Public Sub SetConsigna(valor As Short, CentralNumber As Byte, Index As Byte)
+    Public Sub SetConsigna(valor As Integer, CentralNumber As Byte, Index As Byte)
         If Centrales.Count > CentralNumber Then
             Dim Mycent As Central = Centrales.Item(CentralNumber)
             Dim byte3(6) As Byte
@@ -1142,7 +1143,7 @@ Public Class Service1
             byte3(2) = &H4F
             byte3(3) = &H57
             byte3(4) = Index + 1
-            Dim Val16 As Short = valor And &HFF00
+            Dim Val16 As Integer = valor And &HFF00
             Val16 = Val16 >> 8
             byte3(5) = CByte(Val16)
             If byte3(5) < 255 Then byte3(5) = byte3(5) + 1

@@ -56,15 +56,14 @@ Module ComFirebase
                 Dim message = New FirebaseAdmin.Messaging.Message()
                 Dim payload As Dictionary(Of String, String) = New Dictionary(Of String, String)
                 payload.Add("title", al)
-                ' At 14:07 the body reads "14:7  " plus the text.
-                payload.Add("body", DateTime.Now.Hour.ToString + ":" + DateTime.Now.Minute.ToString + "  " + al)
+                payload.Add("body", DateTime.Now.Hour.ToString + ":" + DateTime.Now.Minute.ToString("00") + "  " + al)
 
                 message.Data = payload
                 message.Token = dv
                 message.Android = New FirebaseAdmin.Messaging.AndroidConfig
                 message.Android.Notification = New FirebaseAdmin.Messaging.AndroidNotification
                 message.Android.Priority = FirebaseAdmin.Messaging.Priority.High
-                message.Android.Notification.Body = DateTime.Now.Hour.ToString + ":" + DateTime.Now.Minute.ToString + "  " + al
+                message.Android.Notification.Body = DateTime.Now.Hour.ToString + ":" + DateTime.Now.Minute.ToString("00") + "  " + al
                 message.Android.Notification.Title = al
                 message.Android.Notification.Sound = sound.ToString
                 Dim response = Await FirebaseMessaging.DefaultInstance.SendAsync(message)

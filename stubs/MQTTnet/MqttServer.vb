@@ -1,6 +1,8 @@
 ' Stand-in for the MQTTnet 2.8 server API that MQTT.vb calls (no served package has it for net48):
 ' an MQTT 3.1.1 broker over TCP that takes CONNECT, PUBLISH at QoS 0 and 1, SUBSCRIBE, UNSUBSCRIBE,
 ' PINGREQ and DISCONNECT from several clients at once and raises the server's events with them.
+' Each CONNECT's user name and password go to the options' connection validator, whose
+' return code the CONNACK carries; a refused client is disconnected.
 ' It passes no message on to subscribers.
 Imports System.IO
 Imports System.Net
@@ -58,9 +60,16 @@ Namespace MQTTnet.Server
         Public Property TopicFilter As String
     End Class
 
+    Public Class MqttConnectionValidatorContext
+        Public Property Username As String
+        Public Property Password As String
+        Public Property ReturnCode As Protocol.MqttConnectReturnCode = Protocol.MqttConnectReturnCode.ConnectionAccepted
+    End Class
+
     Public Class MqttServerOptions
         Public Property Port As Integer = 1883
         Public Property ConnectionBacklog As Integer = 10
+        Public Property ConnectionValidator As Action(Of MqttConnectionValidatorContext)
     End Class
 
     Public Class MqttServerOptionsBuilder
@@ -73,6 +82,11 @@ Namespace MQTTnet.Server
 
         Public Function WithDefaultEndpointPort(Value As Integer) As MqttServerOptionsBuilder
             Options.Port = Value
+            Return Me
+        End Function
+
+        Public Function WithConnectionValidator(Value As Action(Of MqttConnectionValidatorContext)) As MqttServerOptionsBuilder
+            Options.ConnectionValidator = Value
             Return Me
         End Function
 
@@ -99,9 +113,11 @@ Namespace MQTTnet.Server
         Public Event ClientUnsubscribedTopic As EventHandler(Of MqttClientUnsubscribedTopicEventArgs) Implements IMqttServer.ClientUnsubscribedTopic
         Public Event ApplicationMessageReceived As EventHandler(Of MqttApplicationMessageReceivedEventArgs) Implements IMqttServer.ApplicationMessageReceived
         Private Listener As TcpListener
+        Private Opciones As MqttServerOptions
         Private ReadOnly Clients As New List(Of TcpClient)
 
         Public Function StartAsync(Options As MqttServerOptions) As Task Implements IMqttServer.StartAsync
+            Opciones = Options
             Listener = New TcpListener(IPAddress.Any, Options.Port)
             Listener.Start(Options.ConnectionBacklog)
             Dim Hilo As New Thread(AddressOf Aceptar) With {.IsBackground = True}
@@ -131,6 +147,7 @@ Namespace MQTTnet.Server
                 End While
             Catch ex As SocketException
             Catch ex As ObjectDisposedException
+            Catch ex As InvalidOperationException
             End Try
         End Sub
 
@@ -160,10 +177,17 @@ Namespace MQTTnet.Server
                     End While
                     Dim Pos As Integer = 0
                     Select Case Cabecera >> 4
-                        Case 1 ' CONNECT: protocol name, level, flags, keep alive, client id
+                        Case 1 ' CONNECT: protocol name, level, flags, keep alive, client id, will, user name, password
+                            Dim Banderas As Integer = Cuerpo(2 + Cuerpo(1) + 1)
                             Pos = 2 + Cuerpo(1) + 4
                             ClientId = Texto(Cuerpo, Pos)
-                            Flujo.Write({&H20, 2, 0, 0}, 0, 4)
+                            If (Banderas And 4) <> 0 Then Texto(Cuerpo, Pos) : Texto(Cuerpo, Pos)
+                            Dim Contexto As New MqttConnectionValidatorContext
+                            If (Banderas And 128) <> 0 Then Contexto.Username = Texto(Cuerpo, Pos)
+                            If (Banderas And 64) <> 0 Then Contexto.Password = Texto(Cuerpo, Pos)
+                            If Not IsNothing(Opciones.ConnectionValidator) Then Opciones.ConnectionValidator.Invoke(Contexto)
+                            Flujo.Write({&H20, 2, 0, CByte(Contexto.ReturnCode)}, 0, 4)
+                            If Contexto.ReturnCode <> Protocol.MqttConnectReturnCode.ConnectionAccepted Then Exit Do
                             RaiseEvent ClientConnected(Me, New MqttClientConnectedEventArgs With {.ClientId = ClientId})
                         Case 3 ' PUBLISH
                             Dim Qos As Integer = (Cabecera >> 1) And 3
@@ -219,4 +243,11 @@ Namespace MQTTnet.Server
             Return Valor
         End Function
     End Class
+End Namespace
+
+Namespace MQTTnet.Protocol
+    Public Enum MqttConnectReturnCode
+        ConnectionAccepted = 0
+        ConnectionRefusedBadUsernameOrPassword = 4
+    End Enum
 End Namespace

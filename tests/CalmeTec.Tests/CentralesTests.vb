@@ -13,12 +13,18 @@ Public Class CentralesTests
                 Salon.Central.Enviar("ALARMA 1")
                 Assert.Equal("AlmOk 1", Salon.Espera())
                 EsperaLog("Humo -> Salon")
+                If Not IsNothing(FirebaseAdmin.FirebaseApp.DefaultInstance) Then FirebaseAdmin.FirebaseApp.DefaultInstance.Delete()
+                File.Delete(Path.GetDirectoryName(GetType(Service1).Assembly.Location) & "\serviceAccountKey.json")
+                Salon.Central.Enviar("ALARMA 2")
+                Assert.Equal("AlmOk 2", Salon.Espera())
+                Threading.Thread.Sleep(1000)
                 Salon.Central.Enviar("TESCOM")
                 Assert.Equal("COMOK", Salon.Espera())
                 Salon.Central.Enviar("PK 1 2 3 4 5 6 7 8 9 10 0 9 255")
                 Assert.StartsWith("UsePa 9 ", Salon.Espera())
                 Assert.Equal("USEPA 1 1 2 3 4 5 6 7 8 9 10 0", Garaje.Espera())
             Finally
+                Poner(Servicio, "Conectado", False)
                 Servicio.receivingUdpClient.Close()
             End Try
         End Using
@@ -39,6 +45,8 @@ Public Class CentralesTests
             Servicio.SetConsigna(300, 0, 2)
             Assert.Equal("WCOW 3 2 45", Salon.Espera())
             Assert.Equal(300, Salon.Central.Consignas(2))
+            Servicio.SetConsigna(-20, 0, 2)
+            Assert.Equal("WCOW 3 255 237", Salon.Espera())
         End Using
     End Sub
 

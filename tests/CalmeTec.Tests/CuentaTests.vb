@@ -78,6 +78,7 @@ Public Class CuentaTests
                 Assert.True(Rsa.VerifyData(Encoding.ASCII.GetBytes(Jwt(0) & "." & Jwt(1)), "SHA256", Firma))
                 EsperaLog("Agua -> Salon")
             Finally
+                Poner(Servicio, "Conectado", False)
                 Servicio.receivingUdpClient.Close()
                 Firebase.Close()
             End Try

@@ -30,7 +30,7 @@ Module Entorno
 
     Public Function NuevoServicio(Optional Instalacion As String = Inst) As Service1
         File.WriteAllText(AppData & "Inst.xml", Instalacion)
-        File.WriteAllText(AppData & "MQTT.xml", "<MQTT><Config Port=""18830"" />" &
+        File.WriteAllText(AppData & "MQTT.xml", "<MQTT><Config Port=""18830"" User=""casa"" Password=""clave"" />" &
             "<voice_command Topic=""voz/garaje"" Central=""1"" Index=""4"" />" &
             "<Sensores Nombre=""Exterior"" Tipo=""1"" Topic=""sensor/exterior"" /></MQTT>")
         MQTT.PasarelaMqtt.Clear()

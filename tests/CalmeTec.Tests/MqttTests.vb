@@ -1,10 +1,10 @@
 Imports Xunit
 
 Public Class MqttTests
-    Private Shared Sub Publicar(Topic As String, Valor As String)
-        Dim Cliente As Process = Process.Start(New ProcessStartInfo("mosquitto_pub", "-p 18830 -q 1 -t " & Topic & " -m " & Valor) With {.UseShellExecute = False})
+    Private Shared Sub Publicar(Topic As String, Valor As String, Optional Credenciales As String = "-u casa -P clave")
+        Dim Cliente As Process = Process.Start(New ProcessStartInfo("mosquitto_pub", Credenciales & " -p 18830 -q 1 -t " & Topic & " -m " & Valor) With {.UseShellExecute = False})
         Cliente.WaitForExit()
-        Assert.Equal(0, Cliente.ExitCode)
+        Assert.Equal(Credenciales <> "", Cliente.ExitCode = 0)
     End Sub
 
     <Fact>
@@ -13,6 +13,7 @@ Public Class MqttTests
             Dim Servicio As Service1 = NuevoServicio()
             MQTT.Iniciar(Servicio)
             Try
+                Publicar("casa/luz", "9", "")
                 Publicar("casa/luz", "7")
                 Assert.Equal("SVAL 1 8", Salon.Espera())
                 Publicar("casa/temperatura", "215")
@@ -23,6 +24,10 @@ Public Class MqttTests
                 Assert.Equal("DOCOMAN 1", Salon.Espera())
                 Publicar("casa/persianas", "1")
                 Assert.Equal("COMANDO 1", Salon.Espera())
+                Publicar("voz/garaje", "on")
+                Assert.Equal("COMANDO 5", Garaje.Espera())
+                MQTT.Cerrar()
+                MQTT.Iniciar(Servicio)
                 Publicar("voz/garaje", "on")
                 Assert.Equal("COMANDO 5", Garaje.Espera())
                 Publicar("sensor/exterior", "23")
