@@ -315,23 +315,23 @@ Public Class Service1
 
 
     Public Sub SendMeteo()
-        Dim Valor As Byte
-        Dim Maxino, Minino, Salida, Puesta As Byte
+        Dim Fuerza As Byte
+        Dim OcasoMinuto, OcasoHora, OrtoHora, OrtoMinuto As Byte
         Dim Sstring As String = Left(Meteo.orto, 2)
         If IsNumeric(Sstring) Then
-            Salida = CByte(Sstring)
+            OrtoHora = CByte(Sstring)
         End If
         Sstring = Microsoft.VisualBasic.Right(Meteo.orto, 2)
         If IsNumeric(Sstring) Then
-            Puesta = CByte(Sstring)
+            OrtoMinuto = CByte(Sstring)
         End If
         Sstring = Microsoft.VisualBasic.Left(Meteo.ocaso, 2)
         If IsNumeric(Sstring) Then
-            Minino = CByte(Sstring)
+            OcasoHora = CByte(Sstring)
         End If
         Sstring = Microsoft.VisualBasic.Right(Meteo.ocaso, 2)
         If IsNumeric(Sstring) Then
-            Maxino = CByte(Sstring)
+            OcasoMinuto = CByte(Sstring)
         End If
         Dim Temperatura As SByte
 
@@ -343,25 +343,24 @@ Public Class Service1
         End If
 
 
-        Dim WindSpeed As Byte
+        Dim Direccion As Byte
         Select Case Meteo.VientoDir
-            Case "N" : WindSpeed = 1
-            Case "NE" : WindSpeed = 2
-            Case "E" : WindSpeed = 3
-            Case "SE" : WindSpeed = 4
-            Case "S" : WindSpeed = 5
-            Case "SO", "SW" : WindSpeed = 6
-            Case "O", "W" : WindSpeed = 7
-            Case "NO", "NW" : WindSpeed = 8
-            Case Else : WindSpeed = 1
+            Case "N" : Direccion = 1
+            Case "NE" : Direccion = 2
+            Case "E" : Direccion = 3
+            Case "SE" : Direccion = 4
+            Case "S" : Direccion = 5
+            Case "SO", "SW" : Direccion = 6
+            Case "O", "W" : Direccion = 7
+            Case "NO", "NW" : Direccion = 8
+            Case Else : Direccion = 1
         End Select
 
         If IsNumeric(Meteo.WindSpeed) Then
-            Dim Viento_Fuerza As Integer = CType(Meteo.WindSpeed, Integer)
             If CType(Meteo.WindSpeed, Double) > 255 Then
-                Valor = 255
+                Fuerza = 255
             Else
-                Valor = CByte(Viento_Fuerza)
+                Fuerza = CByte(Meteo.WindSpeed)
             End If
         End If
 
@@ -390,13 +389,13 @@ Public Class Service1
             byte15(2) = &H54
             byte15(3) = &H45
             byte15(4) = &H4F
-            byte15(5) = Minino
-            byte15(6) = Maxino
-            byte15(7) = Salida
-            byte15(8) = Puesta
+            byte15(5) = OcasoHora
+            byte15(6) = OcasoMinuto
+            byte15(7) = OrtoHora
+            byte15(8) = OrtoMinuto
             byte15(9) = humedad
-            byte15(10) = WindSpeed
-            byte15(11) = Valor
+            byte15(10) = Direccion
+            byte15(11) = Fuerza
             byte15(12) = pluvial
             byte15(13) = Lluvia_Month
             byte15(14) = CType(Temperatura And &HFF, Byte)
