@@ -847,10 +847,10 @@ Public Class Service1
         Dim CentCont As Integer = -1
         Dim Circuitos As Integer = -1
         Dim ConsignaCount As Integer = -1
-        Dim AlarmaCount As Integer = -1
+        Dim ComandoCount As Integer = -1
         Dim ConditionCount As Integer = -1
         Dim EscenaCount As Integer = -1
-        Dim CommandCount As Integer = -1
+        Dim FuncionCount As Integer = -1
 
 
         If InfoFile.Exists Then
@@ -878,7 +878,7 @@ Public Class Service1
                             ConsignaCount = -1
                             ConditionCount = -1
                             EscenaCount = -1
-                            CommandCount = -1
+                            FuncionCount = -1
 
                             Dim SConSeg As Boolean = CType(ConSeg, Boolean)
                             Mycen = New Central(nombre, Ip, CInt(Puerto), Key, SConSeg, CInt(grupo))
@@ -892,9 +892,7 @@ Public Class Service1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.Circuito
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, Circuitos, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.Circuito, CentCont, Circuitos, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
                         Case "Sensores"
@@ -904,9 +902,7 @@ Public Class Service1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.Consigna
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, ConsignaCount, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.Consigna, CentCont, ConsignaCount, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
 
@@ -927,9 +923,7 @@ Public Class Service1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.Condicionado
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, ConditionCount, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.Condicionado, CentCont, ConditionCount, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
                         Case "Escenas"
@@ -939,33 +933,27 @@ Public Class Service1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.Escena
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, EscenaCount, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.Escena, CentCont, EscenaCount, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
 
                         Case "UserFuncions"
                             If Not IsNothing(XmlReader.GetAttribute("Nombre")) Then
-                                CommandCount = CommandCount + 1
+                                FuncionCount = FuncionCount + 1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.FuncionEspecial
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, CommandCount, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.FuncionEspecial, CentCont, FuncionCount, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
 
                         Case "Comandos"
                             If Not IsNothing(XmlReader.GetAttribute("Nombre")) Then
-                                AlarmaCount = AlarmaCount + 1
+                                ComandoCount = ComandoCount + 1
                                 Dim Topic As String = XmlReader.GetAttribute("topic")
                                 If IsNothing(Topic) Then Continue While
                                 If MQTT.PasarelaMqtt.ContainsKey(Topic) Then Continue While
-                                Dim Tipo As GaldaroMqtt.tipos
-                                Tipo = GaldaroMqtt.tipos.Comando
-                                Dim MyMqtt As New GaldaroMqtt(Tipo, CentCont, AlarmaCount, Topic)
+                                Dim MyMqtt As New GaldaroMqtt(GaldaroMqtt.tipos.Comando, CentCont, ComandoCount, Topic)
                                 MQTT.PasarelaMqtt.Add(Topic, MyMqtt)
                             End If
                     End Select
