@@ -9,7 +9,7 @@ Module ComAnalizador
     Dim BucleComunicacion As Thread
     Dim TramaEntrada As List(Of Byte)
     Public Analizadores As New List(Of Analizador)
-    Dim Frm As Service1
+    Dim PrincipalCode As Service1
     ''' <summary>
     ''' The configuration file is read one line at a time, in this order: slave count, port name,
     ''' baud rate, parity, data bits, stop bits.
@@ -17,8 +17,8 @@ Module ComAnalizador
     Private Const Ruta As String = "C:\Users\Public\Documents\log\ConfigConModBus.cfg"
     '--------------------------------------------------------------------------------
     '--------------------------------------------------------------------------------
-    Public Sub Inicio(Form As Service1)
-        Frm = Form
+    Public Sub Inicio(ser As Service1)
+        PrincipalCode = ser
         IniCOM()
     End Sub
     Public Sub IniCOM()
@@ -86,10 +86,10 @@ Module ComAnalizador
     ''' The handler signature must match the ByRef event declared in Analizador.
     ''' </summary>
     Private Sub Deslatre_Inicio(ByRef an As Analizador)
-        Frm.InicioDeslastre(an)
+        PrincipalCode.InicioDeslastre(an)
     End Sub
     Private Sub Deslatre_Fin(ByRef an As Analizador)
-        Frm.FinDeslastre(an)
+        PrincipalCode.FinDeslastre(an)
     End Sub
     Private Sub BucleCom()
         ComunicaionOK = True
@@ -387,12 +387,12 @@ Module ComAnalizador
     ''' 300 gives "012C", so (1) = 0x01 and (0) = 0x2C.
     ''' </summary>
     Private Function ExtraerByte(valor As Integer) As Byte()
-        Dim ByteErrorEnter(1) As Byte
+        Dim Bytes(1) As Byte
         Dim Dato As String = Hex(valor)
         Dato = Dato.Trim.PadLeft(4, "0")
-        ByteErrorEnter(1) = "&H" & Dato(0) & Dato(1)
-        ByteErrorEnter(0) = "&H" & Dato(2) & Dato(3)
-        Return ByteErrorEnter
+        Bytes(1) = "&H" & Dato(0) & Dato(1)
+        Bytes(0) = "&H" & Dato(2) & Dato(3)
+        Return Bytes
     End Function
     Private Function CRC16(ByVal MB_aray() As Byte, ByVal mNum As Integer) As Long
         Dim tnum As Long = 0
