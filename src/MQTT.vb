@@ -99,13 +99,13 @@ Module MQTT
             PrincipalCode.SelectComando(Ctr, tmp)
         End If
         If PasarelaMqtt.ContainsKey(MSG.ApplicationMessage.Topic) Then
-            Dim Ex = PasarelaMqtt(MSG.ApplicationMessage.Topic)
-            Select Case Ex.Tipo
+            Dim Pasarela = PasarelaMqtt(MSG.ApplicationMessage.Topic)
+            Select Case Pasarela.Tipo
                 Case GaldaroMqtt.tipos.Circuito
                     If IsNumeric(Message) Then
                         Dim llum = CInt(Message)
                         If llum >= 0 And llum < 250 Then
-                            PrincipalCode.SetCircuit(llum, Ex.Central, Ex.Index)
+                            PrincipalCode.SetCircuit(llum, Pasarela.Central, Pasarela.Index)
                         End If
                     End If
 
@@ -113,17 +113,17 @@ Module MQTT
                     If IsNumeric(Message) Then
                         Dim cons = CInt(Message)
                         If cons >= 0 And cons < 65000 Then
-                            PrincipalCode.SetConsigna(cons, Ex.Central, Ex.Index)
+                            PrincipalCode.SetConsigna(cons, Pasarela.Central, Pasarela.Index)
                         End If
                     End If
                 Case GaldaroMqtt.tipos.Escena
-                    PrincipalCode.SelectScene(Ex.Central, Ex.Index)
+                    PrincipalCode.SelectScene(Pasarela.Central, Pasarela.Index)
 
                 Case GaldaroMqtt.tipos.Comando
-                    PrincipalCode.SelectComando(Ex.Central, Ex.Index)
+                    PrincipalCode.SelectComando(Pasarela.Central, Pasarela.Index)
 
                 Case GaldaroMqtt.tipos.FuncionEspecial
-                    PrincipalCode.SelectUserFunction(Ex.Central, Ex.Index)
+                    PrincipalCode.SelectUserFunction(Pasarela.Central, Pasarela.Index)
 
                 Case GaldaroMqtt.tipos.Condicionado
 
