@@ -787,11 +787,11 @@ Public Class Service1
         Try
 
             Dim FileStr As String = "C:\Users\Public\Documents\log\log " & Replace(Date.Today.ToShortDateString, "/", "-") & ".txt"
-            Dim Computer_writer As New StreamWriter(FileStr, True)
-            Using (Computer_writer)
-                Computer_writer.WriteLine(Date.Now.ToShortTimeString() + " " + Val)
+            Dim LogWriter As New StreamWriter(FileStr, True)
+            Using (LogWriter)
+                LogWriter.WriteLine(Date.Now.ToShortTimeString() + " " + Val)
 
-                Computer_writer.Close()
+                LogWriter.Close()
 
             End Using
         Catch ex As Exception
