@@ -96,7 +96,7 @@ Public Class Analizador
 
     Public ReadOnly Property Monofasico As Boolean
         Get
-            Return If(Tipo = TipoAnalizador.SDM120, True, False)
+            Return Tipo = TipoAnalizador.SDM120
         End Get
     End Property
 End Class

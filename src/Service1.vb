@@ -187,7 +187,6 @@ Public Class Service1
                 Dim receiveBytes As Byte() = receivingUdpClient.Receive(RemoteIpEndPoint)
                 If receiveBytes.Length > 0 Then
                     Dim Ip As String = RemoteIpEndPoint.Address.ToString()
-                    Dim bits As New BitArray(receiveBytes)
                     Dim recivedData As String = Encoding.UTF8.GetString(receiveBytes)
                     If recivedData.StartsWith("ALARMA") Then
                         If IpDir.Contains(Ip) AndAlso receiveBytes.Length > 6 Then

@@ -8,7 +8,7 @@ Module ComFirebase
     Private RutaFile As String
     Public Sub Iniciar(ruta As String)
         Dim credential = Google.Apis.Auth.OAuth2.GoogleCredential.FromFile(ruta)
-        Dim app = FirebaseApp.Create(New AppOptions() With {
+        FirebaseApp.Create(New AppOptions() With {
         .Credential = credential
          })
         RutaFile = ruta
@@ -19,7 +19,7 @@ Module ComFirebase
         ' first.
         If IsNothing(FirebaseApp.DefaultInstance) Then
             Dim credential = Google.Apis.Auth.OAuth2.GoogleCredential.FromFile(RutaFile)
-            Dim app = FirebaseApp.Create(New AppOptions() With {
+            FirebaseApp.Create(New AppOptions() With {
             .Credential = credential
              })
         End If
@@ -66,7 +66,7 @@ Module ComFirebase
                 message.Android.Notification.Body = DateTime.Now.Hour.ToString + ":" + DateTime.Now.Minute.ToString("00") + "  " + al
                 message.Android.Notification.Title = al
                 message.Android.Notification.Sound = sound.ToString
-                Dim response = Await FirebaseMessaging.DefaultInstance.SendAsync(message)
+                Await FirebaseMessaging.DefaultInstance.SendAsync(message)
 
 
             Catch ex As Exception
